@@ -408,17 +408,6 @@ Module AppMain
         Return True
     End Function
 
-    Public Function AppPath() As String
-        Dim ret As String = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
-        ' GetDirectoryName already ends in a separator for a drive root, so one is added only when
-        ' missing.
-        If (ret.EndsWith("\") = False) Then
-            ret += "\"
-        End If
-
-        Return ret
-    End Function
-
     Public Sub printException(ByVal msg As String, ByVal ex As Exception)
         Util.initLogger(True)
         Util.log(msg, "")

@@ -47,7 +47,7 @@ Module Util
     ''' <param name="printLog">デバッグモードならTrue,通常モードならFalse</param>
     Public Sub initLogger(printLog As Boolean)
         If printLog Then
-            LogFile = AppMain.AppPath() & "debug.txt"
+            LogFile = AppPath() & "debug.txt"
             DebugMode = True
         Else
             DebugMode = False
@@ -87,4 +87,33 @@ Module Util
     Public Sub endOf(functionName As String)
         log("** " & functionName & "を終了しました **")
     End Sub
+
+    Public Function AppPath() As String
+        Dim ret As String = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
+        ' GetDirectoryName already ends in a separator for a drive root, so one is added only when
+        ' missing.
+        If (ret.EndsWith("\") = False) Then
+            ret += "\"
+        End If
+
+        Return ret
+    End Function
+
+    ''' <summary>
+    ''' ファイルのフルパスを返します
+    ''' </summary>
+    ''' <param name="name">ファイル名</param>
+    ''' <param name="folder">探すフォルダ。空のときは環境変数PATHのフォルダから探します</param>
+    ''' <returns>フルパス。PATHに見つからないときはnameのまま</returns>
+    Public Function getFullPath(ByVal name As String, ByVal folder As String) As String
+        If folder <> "" Then
+            Return folder & name
+        End If
+        For Each dir As String In Split(Environment.GetEnvironmentVariable("PATH"), IO.Path.PathSeparator)
+            If dir <> "" AndAlso IO.File.Exists(IO.Path.Combine(dir, name)) Then
+                Return IO.Path.Combine(dir, name)
+            End If
+        Next
+        Return name
+    End Function
 End Module

@@ -1,0 +1,2 @@
+Public Class TwitterAPI
+End Class
