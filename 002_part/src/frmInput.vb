@@ -59,6 +59,78 @@ Public Class frmInput
         End Select
     End Sub
 
+    ''' <summary>
+    ''' コマンドを実行し、応答を吹き出しとキャラクターに反映します（モデルモード用）
+    ''' </summary>
+    ''' <param name="cmd">入力されたコマンド</param>
+    Public Sub invokeCommandExecuter(ByVal cmd As String)
+        Call Util.startOf(Me.THIS & "invokeCommandExecuter")
+        Dim conf As ConfigManager.ModelData
+        Dim f As frmMain = AppInitializer.f
+        conf = CommandExecuter.execute(cmd)
+        Select Case conf.Action
+            Case "CMD/表示変更"
+                AppInitializer.fLocBefore = f.Location
+                AppInitializer.fSizeBefore = f.Size
+                AppInitializer.reStart(True, True, "")
+                Exit Sub
+            Case "CMD/エラー"
+                MessageBox.Show(conf.Message)
+                txtCommand.Text = "?" + cmd
+                Me.Activate()
+                txtCommand.Focus()
+                txtCommand.SelectAll()
+                Exit Sub
+            Case "CMD/非表示"
+                txtCommand.Text = ""
+                frmOutput.Hide()
+                Me.Hide()
+                f.Hide()
+                Exit Sub
+        End Select
+
+        '' 応答を吹き出しとキャラクターに反映（StyleTimerでmain.pngに戻る）
+        txtCommand.Text = ""
+        frmOutput.txtMessage.Text = conf.Message
+        frmOutput.Show()
+        If conf.Image <> "" Then
+            f.setBackground(ConfigManager.Images(conf.Image))
+            f.MabatakiTimer.Enabled = False
+            f.StyleTimer.Enabled = False
+            f.StyleTimer.Enabled = True
+        End If
+
+        Select Case conf.Action
+            Case "CMD/終了"
+                AppInitializer.terminate()
+            Case "CMD/設定"
+                frmConfig.Show()
+            Case "CMD/モデル"
+                '' いもうとメーカーの終了をフォームのスレッドで受けて再読み込みする
+                f.IMProc = New Process()
+                f.IMProc.StartInfo.FileName = Util.AppPath() & "ImoutoMaker.exe"
+                f.IMProc.EnableRaisingEvents = True
+                f.IMProc.SynchronizingObject = f
+                AddHandler f.IMProc.Exited, AddressOf f.IMProc_OnExit
+                f.IMProc.Start()
+                Exit Sub
+        End Select
+
+        If ConfigManager.AppConf("PREF/HIDDEN_MODE") = "1" Then
+            frmOutput.Hide()
+            Me.Hide()
+            f.Hide()
+        ElseIf ConfigManager.AppConf("PREF/HIDDEN_MODE") = "2" Then
+            f.HideCanceled = False
+            Util.wait(Int(ConfigManager.AppConf("PREF/HIDDEN_DELAY")))
+            If f.HideCanceled = False Then
+                frmOutput.Hide()
+                Me.Hide()
+            End If
+        End If
+        Call Util.endOf(Me.THIS & "invokeCommandExecuter")
+    End Sub
+
     Private Sub txtCommand_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles txtCommand.DragEnter
         Call Util.startOf(Me.THIS & "txtCommand_DragEnter")
         'ドラッグされているデータがファイルの時は、

@@ -271,6 +271,19 @@ Public Class frmMain
         Util.endOf("frmMain.frmMain_FormClosing")
     End Sub
 
+    Private Sub frmMain_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        If ((e.Button And MouseButtons.Left) = MouseButtons.Left) Then
+            ' mousePointはドラッグ用、mousePoint2はクリックとドラッグの判別用
+            mousePoint = New Point(e.X, e.Y)
+            mousePoint2 = Me.Location
+        End If
+    End Sub
+
+    Private Sub frmMain_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        dcPoint = New Point(e.X, e.Y)
+        AsyncTimer.Enabled = True
+    End Sub
+
     Private Sub frmMain_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If ((e.Button And MouseButtons.Left) = MouseButtons.Left) Then
             Me.Left += e.X - mousePoint.X
@@ -402,6 +415,17 @@ Public Class frmMain
         TargetItem.DropDownItems.AddRange(SubItems)
     End Sub
 
+
+    ' ホットキーの登録
+    Public Function Register() As Integer
+        Util.startOf(THIS + System.Reflection.MethodInfo.GetCurrentMethod.Name)
+        hotKeyId = 1
+        hotKeyModifiers = CUInt(ConfigManager.AppConf.Item("PREF/HOTKEY_MOD"))
+        hotKeyKey = CUInt(ConfigManager.AppConf.Item("PREF/HOTKEY_KEY"))
+        ' WM_HOTKEYのlParamは下位ワードが修飾キー、上位ワードが仮想キー
+        hotKeyLParam = New IntPtr(CInt(hotKeyKey << 16 Or hotKeyModifiers))
+        Register = RegisterHotKey(Me.Handle, hotKeyId, hotKeyModifiers, hotKeyKey)
+    End Function
 
     ' ホットキーの登録解除
     Public Function Unregister() As Integer
