@@ -90,7 +90,7 @@ Module ConfigManager
         For Each path As String In IO.Directory.GetFiles(AppPath() & modelFolder)
             Select Case LCase(IO.Path.GetExtension(path))
                 Case ".png", ".gif", ".jpg", ".bmp"
-                    Images(IO.Path.GetFileName(path)) = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(path)))
+                    Images(IO.Path.GetFileName(path)) = New Bitmap(New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(path))))
             End Select
         Next
 
