@@ -1,5 +1,7 @@
 ''' <summary>T1～T9: imoutwit.exe をオプション付きで動かし、標準出力・クリップボード・ストアを見る</summary>
 Public Class Jobs
+    Inherits AppTests
+
     ''' <summary>/h の1行: ID, ローカル時刻, スクリーンネーム, 本文</summary>
     Private Function Line(ByVal i As Integer) As String
         Return i & vbTab & New DateTime(2026, 12, 1, 0, 0, i, DateTimeKind.Utc).ToLocalTime().ToString() & vbTab & "u" & i & vbTab & "hello " & i & vbNewLine

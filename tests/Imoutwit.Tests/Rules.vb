@@ -1,5 +1,7 @@
 ''' <summary>ジョブが頼る決まりごと</summary>
 Public Class Rules
+    Inherits AppTests
+
     Shared Sub New()
         ' プロセス内で AppMain を使う: 設定ファイルは読み込まれた imoutwit.exe の横
         File.Copy(Shipped, Path.Combine(Path.GetDirectoryName(GetType(Crypter).Assembly.Location), "imoutwit.txt"), True)

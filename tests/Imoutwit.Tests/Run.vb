@@ -7,10 +7,13 @@ Module Run
     ''' <summary>リポジトリにある同梱の設定ファイル</summary>
     Public ReadOnly Shipped As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../001_part/src/imoutwit.txt"))
 
+    Public Dirs As New List(Of String)
+
     ''' <summary>exe一式を一時フォルダにコピーし、ストア st に u1～u(n) のつぶやき n 件とトークン tok/sec(alice) を置く</summary>
     Function NewApp(ByVal n As Integer, Optional ByVal SignedIn As Boolean = True) As String
         Dim Dir As String = Path.Combine(Path.GetTempPath(), "imoutwit-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(Dir, "st"))
+        Dirs.Add(Dir)
         For Each f As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
             File.Copy(f, Path.Combine(Dir, Path.GetFileName(f)))
         Next
@@ -105,3 +108,15 @@ Module Run
         XCloseDisplay(d)
     End Sub
 End Module
+
+''' <summary>テストごとに NewApp の一時フォルダを消す</summary>
+Public MustInherit Class AppTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each d As String In Dirs
+            Directory.Delete(d, True)
+        Next
+        Dirs.Clear()
+    End Sub
+End Class
