@@ -25,6 +25,7 @@ Public Class Jobs
         p = Start(Dir, "mono", "imoutwit.exe")
         Win("^Twitter", "key Escape")
         Finish(p)
+        Assert.Equal(0, p.ExitCode)
         ' 正しいPIN: トークンが暗号化されて保存され、次からは認証済み
         p = Start(Dir, "mono", "imoutwit.exe")
         Win("^Twitter", "mousemove --window WIN 150 80 click 1 type " & p.StandardOutput.ReadLine().Substring(5))
