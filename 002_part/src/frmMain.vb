@@ -462,7 +462,7 @@ Public Class frmMain
     Public Sub doHotkeyAction()
         Util.startOf(THIS + System.Reflection.MethodInfo.GetCurrentMethod.Name)
         If ConfigManager.SimpleMode = False Then
-            If ConfigManager.AppConf.Item("PREF/TOGGLE") = "1" And frmInput.txtCommand.Focused = True And (frmInput.txtCommand.Text.StartsWith("?") And frmInput.txtCommand.SelectionLength > 0) = False Then
+            If ConfigManager.AppConf.Item("PREF/TOGGLE") = "1" And frmInput.Visible And frmInput.txtCommand.Focused = True And (frmInput.txtCommand.Text.StartsWith("?") And frmInput.txtCommand.SelectionLength > 0) = False Then
                 Util.log("トグルで非表示処理します", "frmMain.doHotkeyAction")
                 frmInput.txtCommand.Text = ""
                 If ConfigManager.AppConf.Item("PREF/ESCAPE_ACTION") = "1" Then
@@ -498,7 +498,7 @@ Public Class frmMain
                 frmInput.txtCommand.Focus()
             End If
         Else
-            If ConfigManager.AppConf.Item("PREF/TOGGLE") = "1" And txtCommand.Focused = True And (txtCommand.Text.StartsWith("?") And txtCommand.SelectionLength > 0) = False Then
+            If ConfigManager.AppConf.Item("PREF/TOGGLE") = "1" And Me.Visible And txtCommand.Focused = True And (txtCommand.Text.StartsWith("?") And txtCommand.SelectionLength > 0) = False Then
                 Util.log("トグルで非表示処理します", "frmMain.doHotkeyAction")
                 txtCommand.Text = ""
                 If ConfigManager.AppConf.Item("PREF/ESCAPE_ACTION") <> "2" Then

@@ -224,24 +224,34 @@ Public Class Jobs
     <Fact>
     Sub L11_ホットキーとトレイ()
         Run(Sub()
-            ' Mono では隠したフォームの入力欄が Focused のままなので、表示は TOGGLE 0 で確かめる
-            Start("PREF/TOGGLE\t0")
+            Start()
             Tag()
             Dim hotkey As New IntPtr(CInt(AppConf("PREF/HOTKEY_KEY")) << 16 Or CInt(AppConf("PREF/HOTKEY_MOD")))
+            Dim tray = Sub() Invoke(F, "NotifyIcon1_MouseUp", F.NotifyIcon1, Mouse(0, 0))
+            ' 出ていれば CMD/FOCUS の応答つき、入力欄にフォーカスがあればもう一度で隠れる（TOGGLE 1）
+            Dim toggled = Sub(action As Action)
+                action()
+                Assert.True(F.Visible And Input.Visible And Output.Visible)
+                Assert.Equal(Lines("CMD/FOCUS").First(Function(l) l(2) = Said())(1), Shown())
+                Assert.True(Until(Function() Input.txtCommand.Focused))
+                action()
+                Assert.False(Input.Visible Or Output.Visible)
+            End Sub
             Say(Cmd("$TTPC_HIDE"))
             Send(frmMain.WM_HOTKEY, hotkey + 1)
             Assert.False(Input.Visible)
-            Send(frmMain.WM_HOTKEY, hotkey)
-            Assert.True(F.Visible And Input.Visible And Output.Visible)
-            Assert.Equal(Lines("CMD/FOCUS").First(Function(l) l(2) = Said())(1), Shown())
-            ' TOGGLE 1：入力欄にフォーカスがあればもう一度で隠れる
-            AppConf("PREF/TOGGLE") = "1"
-            Assert.True(Until(Function() Input.txtCommand.Focused))
-            Send(frmMain.WM_HOTKEY, hotkey)
-            Assert.False(Input.Visible Or Output.Visible)
-            AppConf("PREF/TOGGLE") = "0"
-            Invoke(F, "NotifyIcon1_MouseUp", F.NotifyIcon1, Mouse(0, 0))
-            Assert.True(Input.Visible And Output.Visible)
+            toggled(Sub() Send(frmMain.WM_HOTKEY, hotkey))
+            toggled(tray)
+            tray()
+            Say("x", Keys.Escape)
+            toggled(tray)
+            Start("PREF/STYLE\t1")
+            Type(F.txtCommand, "x", Keys.Escape)
+            tray()
+            Assert.True(F.Visible)
+            Assert.True(Until(Function() F.txtCommand.Focused))
+            tray()
+            Assert.False(F.Visible)
         End Sub)
     End Sub
 
