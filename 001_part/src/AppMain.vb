@@ -66,7 +66,7 @@ Module AppMain
                 End If
 
                 Timeline = getHomeTimeline(Count, since)
-                Clipboard.SetText(Timeline)
+                If Timeline = "" Then Clipboard.Clear() Else Clipboard.SetText(Timeline)
 
             ElseIf Opt.StartsWith("/h") Then
                 'TLをSTDOUTに放出
@@ -196,6 +196,8 @@ Module AppMain
             ' 140 characters.
             If replyBody.Length <= 140 Then
                 postedTweet = tw.ReplyToUpdate(replyBody, id)
+            Else
+                Throw New ArgumentException("140文字を超えています")
             End If
             Return True
 
@@ -227,7 +229,7 @@ Module AppMain
 
         Catch ex As Exception
             printException("ホームタイムラインの取得に失敗しました", ex)
-            Return False
+            Return ""
         End Try
     End Function
 
@@ -249,7 +251,7 @@ Module AppMain
 
         Catch ex As Exception
             printException("検索結果取得に失敗しました", ex)
-            Return False
+            Return ""
         End Try
     End Function
 

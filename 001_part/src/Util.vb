@@ -1,6 +1,7 @@
 Module Util
     Private LogFile As String = ""
     Private DebugMode As Boolean = False
+    Private r As New System.Random()
 
     ''' <summary>
     ''' メッセージ表示終了用のsub
@@ -25,7 +26,6 @@ Module Util
     ''' <param name="max">生成する乱数の最大値</param>
     ''' <returns>0以上max未満の乱数</returns>
     Public Function getRandom(ByVal max As Integer) As Integer
-        Dim r As New System.Random()
         ' Next throws ArgumentOutOfRangeException for a negative max; a max of 0 returns 0.
         getRandom = r.Next(max)
     End Function

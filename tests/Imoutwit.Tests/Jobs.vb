@@ -41,6 +41,10 @@ Public Class Jobs
 
     <Fact> Sub T2_TimelineToStdout()
         Assert.Equal(Line(25) & Line(24) & Line(23), Imoutwit(NewApp(25), "/h", "3", "20"))
+        ' トークンが使えなくなっていれば取得に失敗し、なにも出さない
+        Dim Dir As String = NewApp(1)
+        File.Delete(Path.Combine(Dir, "st", "tokens.txt"))
+        Assert.Equal("", Imoutwit(Dir, "/h"))
     End Sub
 
     <Fact> Sub T3_TimelineToClipboard()
@@ -51,6 +55,10 @@ Public Class Jobs
             "AppDomain.CurrentDomain.ProcessExit += (s, e) => Console.Write(""CLIP:"" + System.Windows.Forms.Clipboard.GetText()); " &
             "System.Reflection.Assembly.LoadFrom(""imoutwit.exe"").EntryPoint.Invoke(null, new object[] { new[] { ""/hc"", ""2"" } });"))
         Assert.Equal("CLIP:" & Line(25) & Line(24), Out)
+        ' 開始IDより新しいつぶやきがなければ空のまま落ちずに終わる
+        Dim p As Process = Start(Dir, "mono", "imoutwit.exe", "/hc", "2", "25")
+        Finish(p)
+        Assert.Equal(0, p.ExitCode)
     End Sub
 
     <Fact> Sub T4_Reply()

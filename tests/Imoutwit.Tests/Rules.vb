@@ -47,4 +47,12 @@ Public Class Rules
         f.setTimeLine(getHomeTimeline(1) & "a" & vbTab & "b" & vbTab & "c")
         Assert.Equal({"u2", "hello 2", "2"}, f.lvTimeLine.Items.Cast(Of ListViewItem)().Single().SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text))
     End Sub
+
+    <Fact> Sub FailedSearchIsEmpty()
+        ' 発行していないトークンでは検索に失敗し、結果は空
+        Environment.SetEnvironmentVariable("TWITTERVB2_STORE", Path.Combine(NewApp(2), "st"))
+        AppConf = New Hashtable From {{"PREF/TOKEN_KEY", "old"}, {"PREF/TOKEN_SECRET", "sec"}}
+        authenticate(True)
+        Assert.Equal("", getSearchTimeLine("hello"))
+    End Sub
 End Class
