@@ -211,11 +211,12 @@ Module CommandExecuter
 
                     '' フォーム入力を場所置き換え
                     If param <> "" Then
-                        ' Every <EXECARG> is replaced with the typed parameter; without a
-                        ' placeholder the parameter is appended after a space. Example: "/open
-                        ' <EXECARG>" with "a.txt" gives "/open a.txt". With no parameter both
-                        ' placeholders are removed.
-                        If InStr(selector.Arguments, "<EXECARG>") > 0 Then
+                        ' Every <EXECARG> is replaced with the typed parameter and every
+                        ' <EXECARG_ESC> with it URL-encoded; without a placeholder the parameter is
+                        ' appended after a space. Example: "/open <EXECARG>" with "a.txt" gives
+                        ' "/open a.txt". With no parameter both placeholders are removed.
+                        If InStr(selector.Arguments, "<EXECARG>") > 0 Or InStr(selector.Arguments, "<EXECARG_ESC>") > 0 Then
+                            selector.Arguments = Replace(selector.Arguments, "<EXECARG_ESC>", HttpUtility.UrlEncode(param))
                             selector.Arguments = Replace(selector.Arguments, "<EXECARG>", param)
                             log("フォームで引数があったため指定位置に追加しました：" & selector.Arguments, "")
                         Else

@@ -405,7 +405,9 @@ Public Class frmMain
                     AddHandler SubItem.Click, AddressOf StartMenuItemClicked
                 End If
             Else
-                SubItem.Image = System.Drawing.Icon.ExtractAssociatedIcon(cCode).ToBitmap()
+                Using ico As System.Drawing.Icon = System.Drawing.Icon.ExtractAssociatedIcon(cCode)
+                    SubItem.Image = ico.ToBitmap()
+                End Using
                 AddHandler SubItem.Click, AddressOf StartMenuItemClicked
             End If
             SubItems(cnt) = SubItem

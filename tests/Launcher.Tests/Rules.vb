@@ -11,9 +11,9 @@ Public Class Rules
     Sub 縦棒の分割とEXECARGとアットマーク()
         Run(Sub()
             ConfigManager.init(False)
-            Register("A=@memo.sh|<EXECARG>|<EXECARG>", "B=@memo.sh|-a", "C=@memo.sh|[<EXECARG>][<EXECARG_ESC>]", "D=@memo.sh")
-            ' 入力もパスも最初の「|」だけで分け、<EXECARG> はすべて置き換え、なければ後ろに足す
-            For Each c As String() In {({"A|x|y", "x|y|x|y"}), ({"B|z", "-a z"}), ({"C", "[][]"}), ({"D|q r", "q r"})}
+            Register("A=@memo.sh|<EXECARG>|<EXECARG>", "B=@memo.sh|-a", "C=@memo.sh|[<EXECARG>][<EXECARG_ESC>]", "D=@memo.sh", "E=@memo.sh|-q <EXECARG_ESC>")
+            ' 入力もパスも最初の「|」だけで分け、<EXECARG> はすべて（<EXECARG_ESC> は URL エンコードして）置き換え、なければ後ろに足す
+            For Each c As String() In {({"A|x|y", "x|y|x|y"}), ({"B|z", "-a z"}), ({"C", "[][]"}), ({"D|q r", "q r"}), ({"E|a b", "-q a+b"})}
                 CommandExecuter.execute(c(0))
                 Assert.Equal(c(1), Memo(Work & "w/"))
             Next
