@@ -9,10 +9,10 @@ Public Class frmConfig
     Private Commands As List(Of ConfigManager.CommandInfo)
 
     Private Sub frmConfig_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Call Util.startOf(Me.THIS & "frmConfig_Load")
+        Call Util.startOf(THIS & "frmConfig_Load")
         Commands = New List(Of ConfigManager.CommandInfo)(ConfigManager.CommandList)
         showCommands(-1)
-        Call Util.endOf(Me.THIS & "frmConfig_Load")
+        Call Util.endOf(THIS & "frmConfig_Load")
     End Sub
 
     ''' <summary>
@@ -83,14 +83,14 @@ Public Class frmConfig
     End Sub
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
-        Call Util.startOf(Me.THIS & "cmdSave_Click")
+        Call Util.startOf(THIS & "cmdSave_Click")
         ConfigManager.CommandList = Commands
         ConfigManager.saveCommandList()
         Me.Close()
         AppInitializer.fSizeBefore = AppInitializer.f.Size
         AppInitializer.fLocBefore = AppInitializer.f.Location()
         AppInitializer.reStart(False, False, "CMD/設定保存")
-        Call Util.endOf(Me.THIS & "cmdSave_Click")
+        Call Util.endOf(THIS & "cmdSave_Click")
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click

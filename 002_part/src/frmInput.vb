@@ -7,14 +7,14 @@ Public Class frmInput
 
     Sub New()
         ' この呼び出しは、Windows フォーム デザイナで必要です。
-        Call Util.startOf(Me.THIS & "New")
+        Call Util.startOf(THIS & "New")
         InitializeComponent()
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
-        Call Util.endOf(Me.THIS & "New")
+        Call Util.endOf(THIS & "New")
     End Sub
 
     Public Sub init()
-        Call Util.startOf(Me.THIS & "init")
+        Call Util.startOf(THIS & "init")
 
         Dim cmdInfo As ConfigManager.CommandInfo
 
@@ -27,7 +27,7 @@ Public Class frmInput
             End If
         Next
 
-        Call Util.endOf(Me.THIS & "init")
+        Call Util.endOf(THIS & "init")
     End Sub
 
     Private Sub txtCommand_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtCommand.KeyDown
@@ -64,7 +64,7 @@ Public Class frmInput
     ''' </summary>
     ''' <param name="cmd">入力されたコマンド</param>
     Public Sub invokeCommandExecuter(ByVal cmd As String)
-        Call Util.startOf(Me.THIS & "invokeCommandExecuter")
+        Call Util.startOf(THIS & "invokeCommandExecuter")
         Dim conf As ConfigManager.ModelData
         Dim f As frmMain = AppInitializer.f
         conf = CommandExecuter.execute(cmd)
@@ -128,22 +128,22 @@ Public Class frmInput
                 Me.Hide()
             End If
         End If
-        Call Util.endOf(Me.THIS & "invokeCommandExecuter")
+        Call Util.endOf(THIS & "invokeCommandExecuter")
     End Sub
 
     Private Sub txtCommand_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles txtCommand.DragEnter
-        Call Util.startOf(Me.THIS & "txtCommand_DragEnter")
+        Call Util.startOf(THIS & "txtCommand_DragEnter")
         'ドラッグされているデータがファイルの時は、
         '戻り値をCopyとする
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             ' Other data keeps the None effect, so DragDrop is never raised for it.
             e.Effect = DragDropEffects.Copy
         End If
-        Call Util.endOf(Me.THIS & "txtCommand_DragEnter")
+        Call Util.endOf(THIS & "txtCommand_DragEnter")
     End Sub
 
     Private Sub txtCommand_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles txtCommand.DragDrop
-        Call Util.startOf(Me.THIS & "txtCommand_DragDrop")
+        Call Util.startOf(THIS & "txtCommand_DragDrop")
 
         'ドラッグ＆ドロップされたファイルが複数でも、最初のファイルに接続
         frmConfig.Show()
@@ -155,15 +155,15 @@ Public Class frmInput
         frmConfig.txtCommand.Text="あたらしいコマンド"
         frmConfig.txtCommand.SelectAll()
         frmConfig.txtCommand.Focus()
-        Call Util.endOf(Me.THIS & "txtCommand_DragDrop")
+        Call Util.endOf(THIS & "txtCommand_DragDrop")
     End Sub
 
     Private Sub frmInput_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Call Util.startOf(Me.THIS & "frmInput_Load")
+        Call Util.startOf(THIS & "frmInput_Load")
         ' Load runs once, so later moves of the main window are not followed.
         Me.Left = ConfigManager.frmMainLeft + ConfigManager.ModelConf("CONF/UBAL_LEFT")
         Me.Top = ConfigManager.frmMainTop + ConfigManager.ModelConf("CONF/UBAL_TOP")
-        Call Util.endOf(Me.THIS & "frmInput_Load")
+        Call Util.endOf(THIS & "frmInput_Load")
 
     End Sub
 
