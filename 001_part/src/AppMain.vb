@@ -167,9 +167,7 @@ Module AppMain
 
     Public Function postTweet(ByVal body As String) As Boolean
         Try
-            Dim t As TwitterVB2.TwitterStatus
-
-            t = tw.Update(body)
+            tw.Update(body)
             Return True
 
         Catch ex As Exception
@@ -183,7 +181,6 @@ Module AppMain
         Dim replyBody As String = body
         Try
             Dim targetTweet As TwitterVB2.TwitterStatus
-            Dim postedTweet As TwitterVB2.TwitterStatus
 
             If addUserName Then
                 ' This extra request is only made to get the author's screen name; for author
@@ -195,7 +192,7 @@ Module AppMain
             ' The limit is checked after the mention is added, so the mention counts toward the
             ' 140 characters.
             If replyBody.Length <= 140 Then
-                postedTweet = tw.ReplyToUpdate(replyBody, id)
+                tw.ReplyToUpdate(replyBody, id)
             Else
                 Throw New ArgumentException("140文字を超えています")
             End If
@@ -238,10 +235,7 @@ Module AppMain
         Dim ret As String = ""
 
         Try
-            Dim sr As List(Of TwitterVB2.TwitterSearchResult)
             Dim entry As TwitterVB2.TwitterSearchResult
-
-            sr = tw.Search(keyword)
 
             For Each entry In tw.Search(keyword)
                 ret += CStr(entry.ID) + vbTab + entry.AuthorName + vbTab + entry.Content + vbNewLine
@@ -258,8 +252,7 @@ Module AppMain
     Public Function retweetById(ByVal id As Long) As Boolean
 
         Try
-            Dim t As TwitterVB2.TwitterStatus
-            t = tw.Retweet(id)
+            tw.Retweet(id)
             Return True
 
         Catch ex As Exception

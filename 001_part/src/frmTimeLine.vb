@@ -265,11 +265,7 @@ Public Class frmTimeLine
     End Sub
 
     Private Sub 返信ToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles 返信ToolStripMenuItem.Click
-        Dim LvSelectedItemIndex As Integer
-
         If lvTimeLine.SelectedItems.Count = 0 Then Exit Sub
-
-        LvSelectedItemIndex = lvTimeLine.SelectedItems.Item(0).Index
 
         ' The id text is converted to Long; a non-numeric id throws.
         ReplyId = lvTimeLine.SelectedItems.Item(0).SubItems(2).Text

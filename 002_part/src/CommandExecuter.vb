@@ -182,8 +182,6 @@ Module CommandExecuter
                     log("登録コマンドとして処理します", "")
 
                     ''　書く変数初期化
-                    Dim tmpParam As String = ""
-                    Dim tmpUrl As String = ""
                     Dim selector As New ProcessStartInfo
 
                     ' Shell execution lets the registered path be a document or URL as well as a

@@ -445,7 +445,7 @@ Public Class frmMain
             End If
         ElseIf m.Msg = WM_COPYDATA Then
             Dim ftStructIn As COPYDATASTRUCT = CType(m.GetLParam(GetType(COPYDATASTRUCT)), COPYDATASTRUCT)
-            Dim CopyDataString As String = CStr(ftStructIn.lpData)
+            Dim CopyDataString As String = ftStructIn.lpData
             Util.log("リスナがメッセージを受信しました：" & CopyDataString, "")
             If CopyDataString = "$TTPC_FOCUS" Then
                 doHotkeyAction()
@@ -545,9 +545,7 @@ Public Class frmMain
     End Sub
 
     Private Sub txtCommand_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtCommand.KeyDown
-        Dim KeyCode As Keys
-        KeyCode = e.KeyCode
-        Select Case KeyCode
+        Select Case e.KeyCode
             Case Keys.Enter
                 If txtCommand.Text <> "" Then
                     invokeCommandExecuter(txtCommand.Text)
@@ -922,16 +920,10 @@ Public Class frmMain
         Get
             Dim cp As CreateParams = MyBase.CreateParams
             If ConfigManager.SimpleMode = False Then
-                Dim cp_exstyle As Integer = cp.ExStyle
-                cp_exstyle = cp_exstyle Or WS_EX_LAYERED
-                cp.ExStyle = cp_exstyle
+                cp.ExStyle = cp.ExStyle Or WS_EX_LAYERED
             End If
 
-            Dim cp_style As Integer = cp.Style
-            cp_style = cp_style And Not WS_BORDER
-            cp_style = cp_style And Not WS_THICKFRAME
-
-            cp.Style = cp_style
+            cp.Style = cp.Style And Not WS_BORDER And Not WS_THICKFRAME
             Return cp
         End Get
     End Property
