@@ -36,7 +36,7 @@ Public Class Crypter
     End Function
 
     ''' <summary>
-    ''' 【AES】籔き処理を行なう
+    ''' 【AES】復号処理を行なう
     ''' </summary>
     ''' <param name="sourceString"></param>
     ''' <param name="password"></param>

@@ -182,29 +182,29 @@ Module CommandExecuter
                     log("登録コマンドとして処理します", "")
 
                     ''　書く変数初期化
-                    Dim selector As New ProcessStartInfo
+                    Dim startInfo As New ProcessStartInfo
 
                     ' Shell execution lets the registered path be a document or URL as well as a
                     ' program.
-                    selector.UseShellExecute = True
-                    selector.WorkingDirectory = cominfo.WorkDirectory
-                    log("作業ディレクトリ：" & selector.WorkingDirectory, "")
+                    startInfo.UseShellExecute = True
+                    startInfo.WorkingDirectory = cominfo.WorkDirectory
+                    log("作業ディレクトリ：" & startInfo.WorkingDirectory, "")
 
                     '' 引数含み補正
                     If InStr(cominfo.ExecutionPath, "|") > 0 Then
                         Dim iTmppos As Integer = InStr(cominfo.ExecutionPath, "|")
-                        selector.FileName = Left(cominfo.ExecutionPath, iTmppos - 1)
-                        selector.Arguments = Mid(cominfo.ExecutionPath, iTmppos + 1)
-                        log("パスに引数が含まれていたため分割しました（実行パス：" & selector.FileName & "/引数：" & selector.Arguments & "）", "")
+                        startInfo.FileName = Left(cominfo.ExecutionPath, iTmppos - 1)
+                        startInfo.Arguments = Mid(cominfo.ExecutionPath, iTmppos + 1)
+                        log("パスに引数が含まれていたため分割しました（実行パス：" & startInfo.FileName & "/引数：" & startInfo.Arguments & "）", "")
                     Else
-                        selector.FileName = cominfo.ExecutionPath
-                        log("実行パス：" & selector.FileName, "")
+                        startInfo.FileName = cominfo.ExecutionPath
+                        log("実行パス：" & startInfo.FileName, "")
                     End If
 
                     '' extentionパス展開
-                    If Left(selector.FileName, 1) = "@" Then
+                    If Left(startInfo.FileName, 1) = "@" Then
                         log("@マークをextentionに展開します：" & AppPath() & "extention\", "")
-                        selector.FileName = AppPath() & "extention\" & Mid(selector.FileName, 2)
+                        startInfo.FileName = AppPath() & "extention\" & Mid(startInfo.FileName, 2)
                     End If
 
                     '' フォーム入力を場所置き換え
@@ -213,27 +213,27 @@ Module CommandExecuter
                         ' <EXECARG_ESC> with it URL-encoded; without a placeholder the parameter is
                         ' appended after a space. Example: "/open <EXECARG>" with "a.txt" gives
                         ' "/open a.txt". With no parameter both placeholders are removed.
-                        If InStr(selector.Arguments, "<EXECARG>") > 0 Or InStr(selector.Arguments, "<EXECARG_ESC>") > 0 Then
-                            selector.Arguments = Replace(selector.Arguments, "<EXECARG_ESC>", HttpUtility.UrlEncode(param))
-                            selector.Arguments = Replace(selector.Arguments, "<EXECARG>", param)
-                            log("フォームで引数があったため指定位置に追加しました：" & selector.Arguments, "")
+                        If InStr(startInfo.Arguments, "<EXECARG>") > 0 Or InStr(startInfo.Arguments, "<EXECARG_ESC>") > 0 Then
+                            startInfo.Arguments = Replace(startInfo.Arguments, "<EXECARG_ESC>", HttpUtility.UrlEncode(param))
+                            startInfo.Arguments = Replace(startInfo.Arguments, "<EXECARG>", param)
+                            log("フォームで引数があったため指定位置に追加しました：" & startInfo.Arguments, "")
                         Else
-                            selector.Arguments &= " " & param
-                            log("フォームで引数があったため末尾に追加しました：" & selector.Arguments, "")
+                            startInfo.Arguments &= " " & param
+                            log("フォームで引数があったため末尾に追加しました：" & startInfo.Arguments, "")
                         End If
                     Else
-                        selector.Arguments = Replace(selector.Arguments, "<EXECARG>", "")
-                        selector.Arguments = Replace(selector.Arguments, "<EXECARG_ESC>", "")
+                        startInfo.Arguments = Replace(startInfo.Arguments, "<EXECARG>", "")
+                        startInfo.Arguments = Replace(startInfo.Arguments, "<EXECARG_ESC>", "")
                     End If
 
                     '' 実行
                     Try
                         log("Shellで実行します", "")
-                        System.Diagnostics.Process.Start(selector)
+                        System.Diagnostics.Process.Start(startInfo)
 
                         '' メッセージとイメージを取得
                         log("実行しました。登録コマンドに応じたカスタムメッセージを取得します", "")
-                        Dim responcebody As ConfigManager.ModelData = ConfigManager.getModelData("CMD/" & comand, comand, selector.Arguments)
+                        Dim responcebody As ConfigManager.ModelData = ConfigManager.getModelData("CMD/" & comand, comand, startInfo.Arguments)
 
                         '' メッセージとイメージがある場合
                         If Not responcebody.Message = "" And Not responcebody.Image = "" Then

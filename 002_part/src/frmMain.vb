@@ -313,12 +313,12 @@ Public Class frmMain
 
     Private Sub frmMain_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
         Util.log("ドロップされた座標：(" & CStr(e.X - Me.Left) & "," & CStr(e.Y - Me.Top) & ")", "")
-        Dim dcPoint As New Point(e.X - Me.Left, e.Y - Me.Top)
+        Dim dropPoint As New Point(e.X - Me.Left, e.Y - Me.Top)
         Dim Result As DoubleClickAction
         Dim argstr As String 'ファイルパス
         If ConfigManager.SimpleMode = False And ClickArea IsNot Nothing Then
             For Each Result In ClickArea
-                If Result.Area.IsVisible(dcPoint) Then
+                If Result.Area.IsVisible(dropPoint) Then
                     If Result.ExecuteCommand.EndsWith("|") Then
                         argstr = ""
                         For Each filePath As String In CType(e.Data.GetData(DataFormats.FileDrop), String())
