@@ -1,4 +1,4 @@
-''' <summary>T1～T9: imoutwit.exe をオプション付きで動かし、標準出力・クリップボード・ストアを見る</summary>
+''' <summary>いもうとぅいっとの仕事ひとつにテストひとつ。imoutwit.exe をオプション付きで動かし、標準出力・クリップボード・ストアを見る</summary>
 Public Class Jobs
     Inherits AppTests
 
@@ -7,7 +7,7 @@ Public Class Jobs
         Return i & vbTab & New DateTime(2026, 12, 1, 0, 0, i, DateTimeKind.Utc).ToLocalTime().ToString() & vbTab & "u" & i & vbTab & "hello " & i & vbNewLine
     End Function
 
-    <Fact> Sub T1_SignIn()
+    <Fact> Sub SignIn()
         Dim Dir As String = NewApp(0, False)
         Dim p As Process = Start(Dir, "mono", "imoutwit.exe")
         Dim Pin1 As String = p.StandardOutput.ReadLine()
@@ -39,7 +39,7 @@ Public Class Jobs
         Assert.EndsWith(vbTab & "signed in", Store(Dir, "statuses.txt").Last())
     End Sub
 
-    <Fact> Sub T2_TimelineToStdout()
+    <Fact> Sub TimelineToStdout()
         Assert.Equal(Line(25) & Line(24) & Line(23), Imoutwit(NewApp(25), "/h", "3", "20"))
         ' トークンが使えなくなっていれば取得に失敗し、なにも出さない
         Dim Dir As String = NewApp(1)
@@ -47,7 +47,7 @@ Public Class Jobs
         Assert.Equal("", Imoutwit(Dir, "/h"))
     End Sub
 
-    <Fact> Sub T3_TimelineToClipboard()
+    <Fact> Sub TimelineToClipboard()
         ' /hc は Clipboard.SetText の直後に End する。Mono は自分のメッセージループの中でしか
         ' クリップボードを渡さないので、同じ Main を csharp の中で動かし、終了時に X のクリップボードから読む
         Dim Dir As String = NewApp(25)
@@ -61,13 +61,13 @@ Public Class Jobs
         Assert.Equal(0, p.ExitCode)
     End Sub
 
-    <Fact> Sub T4_Reply()
+    <Fact> Sub Reply()
         Dim Dir As String = NewApp(25)
         Imoutwit(Dir, "/re", "24", "hi", "there")
         Assert.Matches("^26\t.*\talice\t24\t@u24 hi there $", Store(Dir, "statuses.txt").Last())
     End Sub
 
-    <Fact> Sub T5_T6_T7_FavouriteAndRetweet()
+    <Fact> Sub FavouriteAndRetweet()
         Dim Dir As String = NewApp(25)
         Imoutwit(Dir, "/f", "3")
         Imoutwit(Dir, "/rt", "4")
@@ -76,14 +76,14 @@ Public Class Jobs
         Assert.Equal({"RT @u4: hello 4", "RT @u5: hello 5"}, Store(Dir, "statuses.txt").Skip(25).Select(Function(l) l.Split(CChar(vbTab))(4)))
     End Sub
 
-    <Fact> Sub T8_Post()
+    <Fact> Sub Post()
         ' 語はスペースでつながり、ちょうど140文字まで投稿される
         Dim Dir As String = NewApp(0)
         Imoutwit(Dir, "x", New String("y"c, 138))
         Assert.EndsWith(vbTab & "alice" & vbTab & "0" & vbTab & "x " & New String("y"c, 138), Store(Dir, "statuses.txt").Single())
     End Sub
 
-    <Fact> Sub T9_TimelineWindow()
+    <Fact> Sub TimelineWindow()
         Dim Dir As String = NewApp(25)
         File.WriteAllText(Path.Combine(Dir, "imoutwit.txt"), Conf(Dir).Replace("WIDTH" & vbTab & "300", "WIDTH" & vbTab & "320").Replace("USER_COLW" & vbTab & "140", "USER_COLW" & vbTab & "90"), SJIS)
         Dim p As Process = Start(Dir, "mono", "imoutwit.exe")

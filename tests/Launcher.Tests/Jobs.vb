@@ -1,8 +1,8 @@
-''' <summary>仕事（JOBS.md の L1～L17）ひとつにテストひとつ。プログラムと同じつなぎ方で動かします。</summary>
+''' <summary>ランチャーの仕事ひとつにテストひとつ。プログラムと同じつなぎ方で動かします。</summary>
 Public Class Jobs
 
     <Fact>
-    Sub L1_モデルモードで起動()
+    Sub モデルモードで起動()
         Run(Sub()
             Start("PREF/LEFT\t120\nPREF/TOP\t80")
             Assert.True(F.Visible And Input.Visible And Output.Visible And F.NotifyIcon1.Visible)
@@ -29,7 +29,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L2_シンプルモードで起動()
+    Sub シンプルモードで起動()
         Run(Sub()
             Start("PREF/STYLE\t1", "書く\t@memo.sh")
             Assert.True(SimpleMode And F.Visible And F.txtCommand.Visible)
@@ -47,7 +47,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L3_登録コマンド()
+    Sub 登録コマンド()
         Run(Sub()
             Start(, "書く\t@memo.sh|-a <EXECARG>\t" & Work & "\n壊れ\t/nonexistent/x")
             Say("書く|b c")
@@ -60,7 +60,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L4_検索()
+    Sub 検索()
         Run(Sub()
             Start()
             Dim url As String = Trim(AppConf("PREF/GOOGLE_URL"))
@@ -71,7 +71,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L5_URL()
+    Sub URL()
         Run(Sub()
             Start()
             For Each url As String In {"https://example.com/?q=1", "http://example.com/a b"}
@@ -82,7 +82,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L6_会話()
+    Sub 会話()
         Run(Sub()
             Add("model/model.txt", "ねえ\teyes_closed.png\tなあに")
             Start()
@@ -94,7 +94,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L7_そのほかはシェルで()
+    Sub そのほかはシェルで()
         Run(Sub()
             Start()
             Say("true")
@@ -107,7 +107,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L8_予約コマンド()
+    Sub 予約コマンド()
         Run(Sub()
             Start()
             Say(Cmd("$TTPC_HIDE"))
@@ -131,9 +131,9 @@ Public Class Jobs
         End Sub)
     End Sub
 
-    ''' <summary>終了は End でプロセスごと終わるので、出力フォルダの写しで exe を動かし xdotool で操作（L15 のドラッグも）</summary>
+    ''' <summary>終了は End でプロセスごと終わるので、出力フォルダの写しで exe を動かし xdotool で操作（ドラッグで移動も）</summary>
     <Fact>
-    Sub L8_終了で形と位置を保存()
+    Sub 終了で形と位置を保存()
         Run(Sub()
             Dim app As String = Work & "app/"
             Process.Start("cp", "-r " & Dir & " " & app).WaitForExit()
@@ -170,7 +170,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L9_設定画面()
+    Sub 設定画面()
         Run(Sub()
             Start()
             Dim n As Integer = CommandList.Count
@@ -194,7 +194,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L10_右クリックメニュー()
+    Sub 右クリックメニュー()
         Run(Sub()
             Start(, "押す\t@memo.sh|menu\t" & Work & "\nweb\thttps://example.com/\nフォルダ\t/tmp")
             Dim menu As ContextMenuStrip = F.ContextMenuStrip1
@@ -222,7 +222,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L11_ホットキーとトレイ()
+    Sub ホットキーとトレイ()
         Run(Sub()
             Start()
             Tag()
@@ -256,7 +256,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L12_ほかのプログラムからのメッセージ()
+    Sub ほかのプログラムからのメッセージ()
         Run(Sub()
             Start()
             Dim copyData = Sub(text As String)
@@ -281,7 +281,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L13_ダブルクリック()
+    Sub ダブルクリック()
         Run(Sub()
             Add("model/model.txt", "AREA/t\tありがとう\t1000,1000\t1100,1100")
             Start()
@@ -299,7 +299,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L14_キャラクターへのドロップ()
+    Sub キャラクターへのドロップ()
         Run(Sub()
             Add("model/model.txt", "AREA/d\t書く|\t1000,1000\t1100,1100\nAREA/e\tありがとう\t2000,2000\t2100,2100")
             Start(, "書く\t@memo.sh\t" & Work)
@@ -312,7 +312,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L15_ドラッグで移動()
+    Sub ドラッグで移動()
         Run(Sub()
             Start()
             Dim at As Point = F.Location
@@ -326,7 +326,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L16_キー操作と補完()
+    Sub キー操作と補完()
         Run(Sub()
             Start()
             Assert.Equal(CommandList.Select(Function(c) c.Command).Where(Function(c) c <> "[区切り線]"), Input.txtCommand.AutoCompleteCustomSource.Cast(Of String)())
@@ -347,7 +347,7 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Sub L17_デバッグログ()
+    Sub デバッグログ()
         Run(Sub()
             Start("PREF/DEBUG_MODE\t1")
             Say("ありがとう")
