@@ -4,7 +4,7 @@ Public Class Rules
 
     Shared Sub New()
         ' プロセス内で AppMain を使う: 設定ファイルは読み込まれた imoutwit.exe の横
-        File.Copy(Shipped, Path.Combine(Path.GetDirectoryName(GetType(Crypter).Assembly.Location), "imoutwit.txt"), True)
+        File.Copy(Shipped, AppPath() & "imoutwit.txt", True)
     End Sub
 
     <Fact> Sub ConfigRoundTripWithCrypter()
@@ -14,7 +14,7 @@ Public Class Rules
         AppConf("PREF/TOKEN_KEY") = "key"
         AppConf("PREF/TOKEN_SECRET") = "secret"
         Assert.True(saveConfig())
-        Dim Saved As String = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(Crypter).Assembly.Location), "imoutwit.txt"), SJIS)
+        Dim Saved As String = File.ReadAllText(AppPath() & "imoutwit.txt", SJIS)
         Assert.StartsWith("#認証情報（暗号化済み）" & vbCrLf & "PREF/TOKEN_KEY" & vbTab & Enc("key") & vbCrLf, Saved)
         AppConf.Clear()
         Assert.True(loadConfig())
