@@ -92,7 +92,7 @@ Module Env
         Add("command.txt", commands)
         Util.initLogger(True)
         AppInitializer.init(True)
-        Pump(50)
+        Util.wait(50)
     End Sub
 
     Sub Add(file As String, lines As String)
@@ -116,19 +116,11 @@ Module Env
         Return CommandList.First(Function(c) c.ExecutionPath = path).Command
     End Function
 
-    Sub Pump(ms As Integer)
-        Dim stopAt As Date = Now.AddMilliseconds(ms)
-        Do
-            Application.DoEvents()
-            Threading.Thread.Sleep(5)
-        Loop While Now < stopAt
-    End Sub
-
     ''' <summary>条件がそろうまで（最長 10 秒）回します</summary>
     Function Until(cond As Func(Of Boolean)) As Boolean
         Dim stopAt As Date = Now.AddSeconds(10)
         Do Until cond() OrElse Now > stopAt
-            Pump(10)
+            Util.wait(10)
         Loop
         Return cond()
     End Function
